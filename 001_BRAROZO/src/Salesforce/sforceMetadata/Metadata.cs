@@ -63,14 +63,18 @@ namespace Salesforce.sforceMetadata
                 // A null or empty metadataObjects list is left unchanged.
                 if (result.metadataObjects != null && result.metadataObjects.Any())
                 {
+                    var metadataObjectNodes = xml.FindNodes("metadataObjects");
+                    var nodeIndex = 0;
                     foreach (var metadataObject in result.metadataObjects)
                     {
-                        metadataObject.childXmlNames = xml.FindNodes("childXmlNames").ToStringArray("http://soap.sforce.com/2006/04/metadata");
-                        metadataObject.directoryName = xml.FindXml("directoryName");
-                        metadataObject.inFolder = ConvertTo<bool>(xml.FindXml("inFolder")) ?? false;
-                        metadataObject.metaFile = ConvertTo<bool>(xml.FindXml("metaFile")) ?? false;
-                        metadataObject.suffix = xml.FindXml("suffix");
-                        metadataObject.xmlName = xml.FindXml("xmlName");
+                        // Each object's values are read from its own metadataObjects node.
+                        var objectXml = metadataObjectNodes[nodeIndex++].OuterXml;
+                        metadataObject.childXmlNames = objectXml.FindNodes("childXmlNames").ToStringArray("http://soap.sforce.com/2006/04/metadata");
+                        metadataObject.directoryName = objectXml.FindXml("directoryName");
+                        metadataObject.inFolder = ConvertTo<bool>(objectXml.FindXml("inFolder")) ?? false;
+                        metadataObject.metaFile = ConvertTo<bool>(objectXml.FindXml("metaFile")) ?? false;
+                        metadataObject.suffix = objectXml.FindXml("suffix");
+                        metadataObject.xmlName = objectXml.FindXml("xmlName");
                     }
                 }
 
