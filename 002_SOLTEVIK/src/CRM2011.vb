@@ -1565,4 +1565,58 @@ Public Class CRM2011
 
         Return ret
     End Function
+
+    ''' <summary>
+    ''' Appends one line per attribute of the entity to coll: its logical name, display label,
+    ''' attribute type and max length (empty where it has none) joined by delimiter, and for a
+    ''' picklist its option labels, joined by picklist_delimiter, as the last part.
+    ''' </summary>
+    Public Shared Function getMetadata(orgSrv As CrmServiceClient, ByRef coll As List(Of String), entityName As String, delimiter As String, picklist_delimiter As String) As Boolean
+        Dim ret As Boolean = False
+
+        Try
+            Dim request As New Messages.RetrieveEntityRequest()
+            request.EntityFilters = Metadata.EntityFilters.Attributes
+            request.LogicalName = entityName
+            Dim response As Messages.RetrieveEntityResponse = CType(orgSrv.Execute(request), Messages.RetrieveEntityResponse)
+
+            For Each attribute As Metadata.AttributeMetadata In response.EntityMetadata.Attributes
+                Dim label As String = ""
+                If (attribute.DisplayName IsNot Nothing AndAlso attribute.DisplayName.UserLocalizedLabel IsNot Nothing) Then
+                    label = attribute.DisplayName.UserLocalizedLabel.Label
+                End If
+
+                Dim maxLength As String = ""
+                If (TypeOf attribute Is Metadata.StringAttributeMetadata) Then
+                    maxLength = CStr(CType(attribute, Metadata.StringAttributeMetadata).MaxLength)
+                ElseIf (TypeOf attribute Is Metadata.MemoAttributeMetadata) Then
+                    maxLength = CStr(CType(attribute, Metadata.MemoAttributeMetadata).MaxLength)
+                End If
+
+                Dim line As String = attribute.LogicalName & delimiter & label & delimiter & attribute.AttributeType.ToString() & delimiter & maxLength
+
+                If (TypeOf attribute Is Metadata.EnumAttributeMetadata) Then
+                    Dim options As New List(Of String)
+                    For Each optionItem As Metadata.OptionMetadata In CType(attribute, Metadata.EnumAttributeMetadata).OptionSet.Options
+                        options.Add(optionItem.Label.UserLocalizedLabel.Label)
+                    Next
+                    line = line & delimiter & String.Join(picklist_delimiter, options)
+                End If
+
+                coll.Add(line)
+            Next
+
+            ret = True
+
+        Catch soapEx As Protocols.SoapException
+            MessageBox.Show(soapEx.Message & vbCr & vbLf & soapEx.Detail.InnerText, "getMetadata",
+                             MessageBoxButtons.OK, MessageBoxIcon.[Error])
+            ret = False
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "getMetadata", MessageBoxButtons.OK, MessageBoxIcon.[Error])
+            ret = False
+        End Try
+
+        Return ret
+    End Function
 End Class

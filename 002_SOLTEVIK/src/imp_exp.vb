@@ -17,9 +17,7 @@ Imports System.Windows.Forms
 ''' The three GUIDs fix this class's COM identity for registered clients, so changing any of them
 ''' breaks existing callers. They must match the constants below.
 ''' </summary>
-<Runtime.InteropServices.Guid("5666E0D4-A47A-11DB-BE87-301556D89593"),
-System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None),
-Microsoft.VisualBasic.ComClass("5666E0D4-A47A-11DB-BE87-301556D89593", "5ECA923E-A47A-11DB-AAEB-4B1556D89593", "65544BAE-A47A-11DB-836E-531556D89593")> _
+<Microsoft.VisualBasic.ComClass("5666E0D4-A47A-11DB-BE87-301556D89593", "5ECA923E-A47A-11DB-AAEB-4B1556D89593", "65544BAE-A47A-11DB-836E-531556D89593")> _
 Public Class imp_exp
 
 #Region "COM GUIDs"
