@@ -271,12 +271,18 @@ namespace Microsoft.Xrm.Tooling.Connector
             if (retrieveEntity == null)
                 throw Fault("0x80040203", "The request " + request.RequestName + " is not supported");
             EntityDef def = Def(retrieveEntity.LogicalName);
-            EntityMetadata metadata = new EntityMetadata { LogicalName = def.Name, DisplayName = new Label(def.Label, 1033) };
+            EntityMetadata metadata = new EntityMetadata { LogicalName = def.Name, DisplayName = LabelOf(def.Label) };
             if ((retrieveEntity.EntityFilters & EntityFilters.Attributes) != 0)
                 typeof(EntityMetadata).GetProperty("Attributes").SetValue(metadata, def.Attributes.Select(Metadata).ToArray());
             RetrieveEntityResponse response = new RetrieveEntityResponse();
             response.Results["EntityMetadata"] = metadata;
             return response;
+        }
+
+        private static Label LabelOf(string text)
+        {
+            LocalizedLabel label = new LocalizedLabel(text, 1033);
+            return new Label(label, new[] { label });
         }
 
         private static AttributeMetadata Metadata(Attr attr)
@@ -292,13 +298,13 @@ namespace Microsoft.Xrm.Tooling.Connector
                 case AttributeTypeCode.Picklist:
                     OptionSetMetadata options = new OptionSetMetadata();
                     foreach (KeyValuePair<int, string> option in attr.Options)
-                        options.Options.Add(new OptionMetadata(new Label(option.Value, 1033), option.Key));
+                        options.Options.Add(new OptionMetadata(LabelOf(option.Value), option.Key));
                     metadata = new PicklistAttributeMetadata { OptionSet = options };
                     break;
                 default: metadata = new UniqueIdentifierAttributeMetadata(); break;
             }
             metadata.LogicalName = attr.Name;
-            metadata.DisplayName = new Label(attr.Label, 1033);
+            metadata.DisplayName = LabelOf(attr.Label);
             return metadata;
         }
     }
