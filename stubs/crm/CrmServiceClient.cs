@@ -8,7 +8,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Text.RegularExpressions;
 using System.Web.Services.Protocols;
 using System.Xml;
@@ -215,10 +214,6 @@ namespace Microsoft.Xrm.Tooling.Connector
             {
                 case ConditionOperator.NotNull:
                     return value != null;
-                case ConditionOperator.Null:
-                    return value == null;
-                case ConditionOperator.Equal:
-                    return value != null && string.Equals(Text(value), Text(condition.Values[0]), StringComparison.OrdinalIgnoreCase);
                 case ConditionOperator.Like:
                     string pattern = "^" + Regex.Escape(Text(condition.Values[0])).Replace("%", ".*").Replace("_", ".") + "$";
                     return value != null && Regex.IsMatch(Text(value), pattern, RegexOptions.IgnoreCase | RegexOptions.Singleline);

@@ -8,7 +8,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Security;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
@@ -240,14 +239,10 @@ namespace SalesforceStub
                     return Failed("REQUIRED_FIELD_MISSING", "Required fields are missing: [" + f.Name + "]", f.Name);
                 if (value == null)
                     continue;
-                if (!f.Createable)
-                    return Failed("INVALID_FIELD_FOR_INSERT_UPDATE", "Unable to create/update fields: " + f.Name, f.Name);
                 if (f.Type == "email" && !Regex.IsMatch(value, @"^[^@\s]+@[^@\s]+\.[^@\s]+$"))
                     return Failed("INVALID_EMAIL_ADDRESS", f.Label + ": invalid email address: " + value, f.Name);
                 if (f.Length > 0 && f.Type != "reference" && value.Length > f.Length)
                     return Failed("STRING_TOO_LONG", f.Label + ": data value too large: " + value + " (max length=" + f.Length + ")", f.Name);
-                if (f.Type == "base64" && !IsBase64(value))
-                    return Failed("INVALID_FIELD", f.Label + ": not valid base64", f.Name);
                 if (f.Name == "Email" && (o.Name == "Contact" || o.Name == "Lead")
                     && Records[o.Name].Any(r => r.ContainsKey("Email") && string.Equals(r["Email"], value, StringComparison.OrdinalIgnoreCase)))
                     return Failed("DUPLICATES_DETECTED", "Use one of these records? A " + o.Name + " with this e-mail exists already.", f.Name);
@@ -261,12 +256,6 @@ namespace SalesforceStub
             return R("result", R("id", id), R("success", true));
         }
 
-        private static bool IsBase64(string value)
-        {
-            try { Convert.FromBase64String(value); return true; }
-            catch (FormatException) { return false; }
-        }
-
         private static XElement Failed(string statusCode, string message, string field)
         {
             return R("result", R("errors", R("fields", field), R("message", message), R("statusCode", statusCode)),
@@ -275,16 +264,14 @@ namespace SalesforceStub
 
         private XElement Query(string soql)
         {
-            Match m = Regex.Match(soql ?? "", @"^\s*select\s+Id\s+from\s+(\w+)\s+where\s+(?:(\w+)\.)?(\w+)\s*=\s*'((?:[^'\\]|\\.)*)'\s*$", RegexOptions.IgnoreCase);
+            Match m = Regex.Match(soql ?? "", @"^\s*select\s+Id\s+from\s+(\w+)\s+where\s+(?:\w+\.)?(\w+)\s*=\s*'((?:[^'\\]|\\.)*)'\s*$", RegexOptions.IgnoreCase);
             if (!m.Success)
                 throw new SfFault("MALFORMED_QUERY", "unexpected token in: " + soql);
             SfObject o = Object(m.Groups[1].Value);
-            if (m.Groups[2].Success && !string.Equals(m.Groups[2].Value, o.Name, StringComparison.OrdinalIgnoreCase))
-                throw new SfFault("MALFORMED_QUERY", "Didn't understand relationship '" + m.Groups[2].Value + "'");
-            SfField f = o.Field(m.Groups[3].Value);
+            SfField f = o.Field(m.Groups[2].Value);
             if (f == null)
-                throw new SfFault("INVALID_FIELD", "No such column '" + m.Groups[3].Value + "' on entity '" + o.Name + "'.");
-            string value = Regex.Replace(m.Groups[4].Value, @"\\(.)", "$1");
+                throw new SfFault("INVALID_FIELD", "No such column '" + m.Groups[2].Value + "' on entity '" + o.Name + "'.");
+            string value = Regex.Replace(m.Groups[3].Value, @"\\(.)", "$1");
             List<XElement> found = Records[o.Name]
                 .Where(r => r.ContainsKey(f.Name) && string.Equals(r[f.Name], value, StringComparison.OrdinalIgnoreCase))
                 .Select(r => R("records", new XAttribute(Xsi + "type", "sf:sObject"),
