@@ -43,6 +43,7 @@ namespace BRAROZO.Tests
             mapping.Add(CIFieldsID.Company, new EntityAndFieldName("Account", "Name"));
             mapping.Add(CIFieldsID.Phone, new EntityAndFieldName("Contact", "Phone"));
             mapping.Add(CIFieldsID.Phone, new EntityAndFieldName("Account", "Phone"));
+            mapping.Add(CIFieldsID.Phone, new EntityAndFieldName("Contact", "OtherPhone"));
             mapping.AddParent("AccountId", "Account");
             mapping.AddChild(new EntityAndFieldName("Note", "ParentId"));
 
@@ -69,6 +70,8 @@ namespace BRAROZO.Tests
             contact.SetFieldValue(CIFieldsID.Phone, "+1 555 0100");
             Assert.Equal(new Dictionary<string, string> { { "Name", "Acme" }, { "Phone", "+1 555 0100" } },
                 mapping.FieldNameFielValue_By_Entity_Name(contact, mapping, "Account"));
+            Assert.Equal(new Dictionary<string, string> { { "LastName", "Smith" }, { "Phone", "+1 555 0100" }, { "OtherPhone", "+1 555 0100" } },
+                mapping.FieldNameFielValue_By_Entity_Name(contact, mapping, "Contact"));
         }
     }
 }

@@ -38,7 +38,11 @@ namespace BRAROZO.Tests
                 "<metadataObjects><directoryName>documents</directoryName><inFolder>true</inFolder><metaFile>true</metaFile>" +
                 "<xmlName>Document</xmlName></metadataObjects>" +
                 "<organizationNamespace>acme</organizationNamespace><partialSaveAllowed>true</partialSaveAllowed>" +
-                "<testRequired>false</testRequired></DescribeMetadataResult>");
+                "<testRequired>false</testRequired>" +
+                "<valueTypes><valueTypeFields><ValueTypeComparison><fieldName>Name</fieldName><minOccurs>1</minOccurs></ValueTypeComparison></valueTypeFields></valueTypes>" +
+                "<valueTypes><valueTypeFields><ValueTypeComparison><fieldName>Label</fieldName></ValueTypeComparison></valueTypeFields>" +
+                "<valueTypeFields><ValueTypeComparison><fieldName>Type</fieldName><isNameField>true</isNameField></ValueTypeComparison></valueTypeFields></valueTypes>" +
+                "</DescribeMetadataResult>");
             Assert.Equal("acme", result.organizationNamespace);
             Assert.True(result.partialSaveAllowed);
             Assert.Equal(2, result.metadataObjects.Length);
@@ -49,6 +53,10 @@ namespace BRAROZO.Tests
             Assert.Equal("documents", result.metadataObjects[1].directoryName);
             Assert.True(result.metadataObjects[1].inFolder);
             Assert.Empty(result.metadataObjects[1].childXmlNames);
+            Assert.Equal("Name", Assert.IsType<ValueTypeComparison>(Assert.Single(result.valueTypes[0].valueTypeFields)).fieldName);
+            Assert.Equal(1, ((ValueTypeComparison)result.valueTypes[0].valueTypeFields[0]).minOccurs);
+            Assert.Equal(new[] { "Label", "Type" }, Array.ConvertAll(result.valueTypes[1].valueTypeFields, f => ((ValueTypeComparison)f).fieldName));
+            Assert.True(((ValueTypeComparison)result.valueTypes[1].valueTypeFields[1]).isNameField);
 
             Assert.Null(DescribeMetadataResult.Load("").metadataObjects);
         }

@@ -83,9 +83,12 @@ namespace Salesforce.sforceMetadata
                     // A single serializer is built once and reused for every valueTypeFields node.
                     var serializerValueTypeComparison = new XmlSerializer(typeof(ValueTypeComparison));
 
+                    var valueTypeNodes = xml.FindNodes("valueTypes");
+                    var valueTypeNodeIndex = 0;
                     foreach (var valueType in result.valueTypes)
                     {
-                        var valueTypeFields = xml.FindNodes("valueTypeFields");
+                        // Each value type gets only the valueTypeFields of its own valueTypes node.
+                        var valueTypeFields = valueTypeNodes[valueTypeNodeIndex++].OuterXml.FindNodes("valueTypeFields");
 
                         if (valueTypeFields != null && valueTypeFields.Any())
                         {

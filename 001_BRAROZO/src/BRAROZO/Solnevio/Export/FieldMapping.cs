@@ -193,8 +193,7 @@ namespace BRAROZO.Solnevio.Export
         /// </summary>
         public IList<CIFieldsID> GetMappedCIFields(string entityName)
         {
-            // An id is added once per matching field, so an id mapped to two fields of the same
-            // entity appears twice in the result.
+            // An id is added once, even when it is mapped to two fields of the same entity.
             List<CIFieldsID> lstResult = new List<CIFieldsID>();
 
             foreach (KeyValuePair<CIFieldsID, List<EntityAndFieldName>> kvp in _mapping)
@@ -204,6 +203,7 @@ namespace BRAROZO.Solnevio.Export
                     if (currentEntAndFn.EntityName.ToLower() == entityName.ToLower())
                     {
                         lstResult.Add(kvp.Key);
+                        break;
                     }
                 }
             }
@@ -263,9 +263,9 @@ namespace BRAROZO.Solnevio.Export
                 //Fill the dictionary with the value and fields concerned...
                 foreach (EntityAndFieldName entAndFn in fieldMapping.GetMappingByCIFieldID(cifId))
                 {
-                    // Duplicated ids from GetMappedCIFields, or two ids mapped to the same field,
-                    // make Add throw ArgumentException for an existing key; the keys are
-                    // case-sensitive here although matching elsewhere is not.
+                    // Two ids mapped to the same field make Add throw ArgumentException for an
+                    // existing key; the keys are case-sensitive here although matching elsewhere
+                    // is not.
                     if (entAndFn.EntityName.ToLower() == entityName.ToLower())
                     { 
                         // Reads values from the contact, and works on the fieldMapping argument,

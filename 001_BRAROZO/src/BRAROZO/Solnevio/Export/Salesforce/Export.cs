@@ -417,6 +417,8 @@ namespace BRAROZO.Solnevio.Export.Salesforce
                 {
                     Trace.WriteLine("Creating custom entity metadata (call to sforceMetadata.create) ...");
                     global::Salesforce.sforceMetadata.SaveResult saveResult = _metadataService.createMetadata(new global::Salesforce.sforceMetadata.Metadata[] { entity })[0];
+                    if (!saveResult.success)
+                        throw new BRAROZO.Common.Export.Exception(saveResult.fullName, ErrorCode.createEntity);
                 }
                 catch (SoapException soap_e)
                 {
@@ -471,6 +473,8 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             {
                 Trace.WriteLine("Adding field to custom entity metadata (call to sforceMetadata.create) ...");
                 global::Salesforce.sforceMetadata.SaveResult saveResult = _metadataService.createMetadata(new global::Salesforce.sforceMetadata.Metadata[] { panel })[0];
+                if (!saveResult.success)
+                    throw new BRAROZO.Common.Export.Exception(saveResult.fullName, ErrorCode.createEntity);
             }
             catch (SoapException soap_e)
             {
@@ -567,7 +571,8 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             try
             {
                 queryResult = _sforceService.query(string.Format("select Id from {0} where {0}.Name='{1}'", entity_name, _escapeSoqlString(record_name_content)));
-                for (int i = 0; i < queryResult.size; ++i)
+                // size counts every match, but records holds only this first batch.
+                for (int i = 0; i < queryResult.size && i < queryResult.records.Length; ++i)
                 {
                     id.Add(queryResult.records[i].Id);
                 }
