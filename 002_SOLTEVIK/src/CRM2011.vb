@@ -25,6 +25,7 @@ Public Class CRM2011
         Dim loginForm As LoginForm1 = New LoginForm1(strs)
         loginForm.ShowDialog()
         userCancel = loginForm.userCancel
+        loginForm.Dispose()
     End Sub
 
     ''' <summary>
@@ -1160,98 +1161,98 @@ Public Class CRM2011
 
             Dim goodField As String
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.FirstName)
-            If (Not _limitToMaxLen(config, param_firstname, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.FirstName)
+            If (Not _limitToMaxLen(config, param_firstname, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_firstname
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.LastName)
-            If (Not _limitToMaxLen(config, param_lastname, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.LastName)
+            If (Not _limitToMaxLen(config, param_lastname, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_lastname
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Title)
-            If (Not _limitToMaxLen(config, param_jobtitle, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Title)
+            If (Not _limitToMaxLen(config, param_jobtitle, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_jobtitle
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine1)
-            If (Not _limitToMaxLen(config, param_address1_line1, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.AddressLine1)
+            If (Not _limitToMaxLen(config, param_address1_line1, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_line1
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine2)
-            If (Not _limitToMaxLen(config, param_address1_line2, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.AddressLine2)
+            If (Not _limitToMaxLen(config, param_address1_line2, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_line2
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine3)
-            If (Not _limitToMaxLen(config, param_address1_line3, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.AddressLine3)
+            If (Not _limitToMaxLen(config, param_address1_line3, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_line3
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.City)
-            If (Not _limitToMaxLen(config, param_address1_city, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.City)
+            If (Not _limitToMaxLen(config, param_address1_city, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_city
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ZipCode)
-            If (Not _limitToMaxLen(config, param_address1_postalcode, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.ZipCode)
+            If (Not _limitToMaxLen(config, param_address1_postalcode, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_postalcode
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.State)
-            If (Not _limitToMaxLen(config, param_address1_stateorprovince, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.State)
+            If (Not _limitToMaxLen(config, param_address1_stateorprovince, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_stateorprovince
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Country)
-            If (Not _limitToMaxLen(config, param_address1_country, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Country)
+            If (Not _limitToMaxLen(config, param_address1_country, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_address1_country
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Phone)
-            If (Not _limitToMaxLen(config, param_telephone1, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Phone)
+            If (Not _limitToMaxLen(config, param_telephone1, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_telephone1
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.SecondPhone)
-            If (Not _limitToMaxLen(config, param_telephone2, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.SecondPhone)
+            If (Not _limitToMaxLen(config, param_telephone2, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_telephone2
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Fax)
-            If (Not _limitToMaxLen(config, param_fax, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Fax)
+            If (Not _limitToMaxLen(config, param_fax, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_fax
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Mobile)
-            If (Not _limitToMaxLen(config, param_mobilephone, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Mobile)
+            If (Not _limitToMaxLen(config, param_mobilephone, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_mobilephone
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Email)
-            If (Not _limitToMaxLen(config, param_emailaddress1, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Email)
+            If (Not _limitToMaxLen(config, param_emailaddress1, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_emailaddress1
 
-            goodField = config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Website)
-            If (Not _limitToMaxLen(config, param_websiteurl, goodField, EntityName.Contact)) Then
+            goodField = config.Entities(entityName).FieldMapping(Entity.FieldName.Website)
+            If (Not _limitToMaxLen(config, param_websiteurl, goodField, entityName)) Then
                 Return False
             End If
             contactentity(goodField) = param_websiteurl

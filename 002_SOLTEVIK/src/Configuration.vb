@@ -35,7 +35,7 @@ Public Class Configuration
         Dim ini = New ComINI
         ' All seven sections must exist; the first missing one returns False.
         For Each section As String In sectionsList
-            If Not ini.ExisteSection(_Path_INI_file, section) Then
+            If Not ini.ExisteSection(Path_INI_file, section) Then
                 Return False
             End If
         Next

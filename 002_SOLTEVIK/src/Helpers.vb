@@ -104,6 +104,7 @@ Public Class Helpers
         binary.Write(bytes)
         binary.Close()
         newFile.Close()
+        Return True
     End Function
 
     Public Shared Function splitLngStr(ByVal str As String, ByRef forceDlg As Boolean) As stringsFromCI

@@ -203,6 +203,13 @@ Public Class imp_exp
             Dim myResponse As RetrieveEntityResponse = CType(_organizationService.Execute(myRequest), RetrieveEntityResponse)
 
             EntityExists = True
+        Catch ex As System.ServiceModel.FaultException(Of OrganizationServiceFault)
+            ' The service reports a missing entity as a fault with this code: a plain "no" with no
+            ' dialog. Any other fault also returns False, but shows its message first.
+            If ex.Detail.ErrorCode <> &H80040217 Then
+                MessageBox.Show(ex.Message, "Cardiris (EntityExists)", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+            EntityExists = False
         Catch ex As SoapException
             ' Only this fault code is treated as a plain "no" with no dialog. Any other SOAP fault
             ' also returns False, but shows its detail first.

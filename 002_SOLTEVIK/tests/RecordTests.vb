@@ -135,6 +135,16 @@ Public Class RecordTests
                                        "", "", "", "", Nothing, "", Nothing, "", Nothing))
         Assert.DoesNotContain(NotesOf(id), Function(n As Microsoft.Xrm.Sdk.Entity) n("subject") = "Skype")
         Assert.Equal(newCompany, CType(Record("contact", id)("parentcustomerid"), EntityReference).Name)
+
+        Dim leadIni = TempFile({})
+        File.WriteAllText(leadIni, File.ReadAllText(IniFor("Lead")).Replace("[MetaData-FieldLength-contact]" & vbLf & "firstname=50", "[MetaData-FieldLength-contact]" & vbLf & "firstname=5"))
+        Dim leads As New imp_exp()
+        Assert.True(leads.getCRMService(Captions, leadIni))
+        Dim lead = AddCard(leads, "Sam", "Old", Unique("Initrode"))
+        Assert.True(leads.UpdateAContact(lead.ToString(), "Samantha", "New", "", "", "", "", "", "", "", "", "", "", "", "", "", "",
+                                         "", "Initrode", "", "", Nothing, "", Nothing, "", Nothing))
+        Assert.Equal("Samantha", Record("lead", lead)("firstname"))
+        Assert.Equal("Initrode", Record("lead", lead)("companyname"))
     End Sub
 
     <Fact>
@@ -154,6 +164,9 @@ Public Class RecordTests
         Dim images = ImagesOf(id)
         Assert.Equal(New Byte() {1, 1, 2}, images("scan.png"))
         Assert.Equal(New Byte() {3, 5, 8}, images("photo.png"))
+        Dim copy = TempFile({})
+        Assert.True(Helpers.write_file_from_base64(Convert.ToBase64String(images("photo.png")), copy))
+        Assert.Equal(New Byte() {3, 5, 8}, File.ReadAllBytes(copy))
         Dim front As String = "none", back As String = "none", picture As String = "none"
         Assert.True(crm.getimages(id, front, back, picture))
         Assert.Equal({"none", "none", "none"}, {front, back, picture})

@@ -2,15 +2,15 @@
 // CRM server, with the members CRM2011 calls. It holds one organisation in memory for the process
 // (entities and attributes from schema.txt beside it) and does the server's work itself: Create,
 // Retrieve, RetrieveMultiple of a QueryExpression, Update, Delete and Execute of a
-// RetrieveEntityRequest. Refusals are SoapExceptions whose Detail holds the server's error code.
+// RetrieveEntityRequest. Refusals are FaultExceptions whose OrganizationServiceFault holds the
+// server's error code, as the real service throws them.
 // The sign-in is not rebuilt: a well-formed connection string connects.
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
-using System.Web.Services.Protocols;
-using System.Xml;
+using System.ServiceModel;
 using Microsoft.Xrm.Sdk;
 using Microsoft.Xrm.Sdk.Messages;
 using Microsoft.Xrm.Sdk.Metadata;
@@ -95,14 +95,10 @@ namespace Microsoft.Xrm.Tooling.Connector
             return schema;
         }
 
-        private static SoapException Fault(string code, string message)
+        private static FaultException<OrganizationServiceFault> Fault(string code, string message)
         {
-            XmlDocument doc = new XmlDocument();
-            XmlNode detail = doc.CreateElement("detail");
-            XmlNode fault = detail.AppendChild(doc.CreateElement("OrganizationServiceFault"));
-            fault.AppendChild(doc.CreateElement("ErrorCode")).InnerText = code;
-            fault.AppendChild(doc.CreateElement("Message")).InnerText = message;
-            return new SoapException(message, SoapException.ClientFaultCode, "", detail);
+            OrganizationServiceFault fault = new OrganizationServiceFault { ErrorCode = unchecked((int)Convert.ToUInt32(code, 16)), Message = message };
+            return new FaultException<OrganizationServiceFault>(fault, new FaultReason(message));
         }
 
         private static EntityDef Def(string entityName)
