@@ -99,9 +99,9 @@ namespace BRAROZO.Solnevio.Export
             {
                 // First mapping for this id creates its list, so every key in _mapping always
                 // holds at least one pair.
-                List<EntityAndFieldName> entranFl = new List<EntityAndFieldName>();
-                entranFl.Add(entityAndFieldName);
-                _mapping[id] = entranFl;
+                List<EntityAndFieldName> entityAndFieldNames = new List<EntityAndFieldName>();
+                entityAndFieldNames.Add(entityAndFieldName);
+                _mapping[id] = entityAndFieldNames;
             }
         }
 

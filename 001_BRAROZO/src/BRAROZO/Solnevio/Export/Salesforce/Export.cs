@@ -30,8 +30,7 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             string          log = "";
 
             if (ProxyServer.Get(ref proxy_address, ref proxy_port, ref log)) {
-                WebProxy webProx = new WebProxy(proxy_address, (int)proxy_port);
-                proxy = webProx;
+                proxy = new WebProxy(proxy_address, (int)proxy_port);
             } else {
                 Trace.WriteLine(log);
             }
@@ -156,8 +155,6 @@ namespace BRAROZO.Solnevio.Export.Salesforce
 
         private Field _getField(string EntityName, string FieldName)
         {
-            List<string> l = new List<string>();
-            
             foreach (Field field in _entity(new NameAndLabel(EntityName)).Fields)
             {
      
@@ -461,18 +458,18 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             name = co_suffix(name);
             customentity_name = co_suffix(customentity_name);
 
-            global::Salesforce.sforceMetadata.CustomField panel = new global::Salesforce.sforceMetadata.CustomField();
-            panel.description = description;
-            panel.fullName = customentity_name + "." + name;
-            panel.label = label;
-            panel.type = global::Salesforce.sforceMetadata.FieldType.Text;
-            panel.length = 255;
-            panel.lengthSpecified = true;
+            global::Salesforce.sforceMetadata.CustomField field = new global::Salesforce.sforceMetadata.CustomField();
+            field.description = description;
+            field.fullName = customentity_name + "." + name;
+            field.label = label;
+            field.type = global::Salesforce.sforceMetadata.FieldType.Text;
+            field.length = 255;
+            field.lengthSpecified = true;
 
             try
             {
                 Trace.WriteLine("Adding field to custom entity metadata (call to sforceMetadata.create) ...");
-                global::Salesforce.sforceMetadata.SaveResult saveResult = _metadataService.createMetadata(new global::Salesforce.sforceMetadata.Metadata[] { panel })[0];
+                global::Salesforce.sforceMetadata.SaveResult saveResult = _metadataService.createMetadata(new global::Salesforce.sforceMetadata.Metadata[] { field })[0];
                 if (!saveResult.success)
                     throw new BRAROZO.Common.Export.Exception(saveResult.fullName, ErrorCode.createEntity);
             }
@@ -510,7 +507,7 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             sob.type = entity_name;
             sob.Any = sob_any.ToArray();
             l.Add(sob);
-            global::Salesforce.sforce.sObject[] conts = l.ToArray();
+            global::Salesforce.sforce.sObject[] sObjects = l.ToArray();
 
             entity_id = null;
 
@@ -518,7 +515,7 @@ namespace BRAROZO.Solnevio.Export.Salesforce
             try
             {
                 Trace.WriteLine("Creating entity (call to sforce.create) ...");
-                saveResults = _sforceService.create(conts);
+                saveResults = _sforceService.create(sObjects);
             }
             catch (SoapException soap_e)
             {

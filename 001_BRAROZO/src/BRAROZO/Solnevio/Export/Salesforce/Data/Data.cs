@@ -25,12 +25,12 @@ namespace BRAROZO.Solnevio.Export.Salesforce.Data
 
     public class Field
     {        
-        public Field(NameAndLabel name_and_label, int length, string[] referencesToEntityNames, bool isWrtiable)
+        public Field(NameAndLabel name_and_label, int length, string[] referencesToEntityNames, bool isWritable)
         {
             _name_and_label = name_and_label;
             _length = length;
             _referencesToEntityNames = referencesToEntityNames;
-            _isWritable = isWrtiable;
+            _isWritable = isWritable;
         }
 
         private readonly NameAndLabel               _name_and_label;
