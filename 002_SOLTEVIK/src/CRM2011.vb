@@ -89,7 +89,7 @@ Public Class CRM2011
     ''' </summary>
     Public Shared Function getCRMService(ByRef orgSrv As CrmServiceClient, ByVal forcedisplayLogForm As Boolean, ByVal strs As stringsFromCI) As Boolean
         Dim userCancel As Boolean
-        Dim ret As Object = False
+        Dim ret As Boolean = False
 
         If (Not forcedisplayLogForm) Then
             ret = _getOrgSrv(orgSrv, False)
@@ -114,10 +114,10 @@ Public Class CRM2011
     ''' </summary>
     Public Shared Function getAContactFromContactid(entityParam As EntityName, orgSrv As CrmServiceClient, config As Configuration, ByRef myEntity As MyEntity, contactidparam As String) As Boolean
         Dim ret As Boolean = False
-        Dim myNotes As New String("")
-        Dim frontIMGparam As New String("")
-        Dim backIMGparam As New String("")
-        Dim picIMGparam As New String("")
+        Dim myNotes As String = ""
+        Dim frontIMGparam As String = ""
+        Dim backIMGparam As String = ""
+        Dim picIMGparam As String = ""
         myEntity = New MyEntity()
         myEntity.contactid = contactidparam
 
@@ -147,39 +147,38 @@ Public Class CRM2011
                     config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID)})
 
                 ' The enum name, lowercased, serves as the logical entity name.
-                Dim orgCompany As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(entityLogicalName.ToLower(), New Guid(contactidparam), cols)
+                Dim orgContact As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(entityLogicalName.ToLower(), New Guid(contactidparam), cols)
 
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.FirstName), orgCompany.Attributes, myEntity.firstname)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.LastName), orgCompany.Attributes, myEntity.lastname)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Title), orgCompany.Attributes, myEntity.jobtitle)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine1), orgCompany.Attributes, myEntity.address1_line1)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine2), orgCompany.Attributes, myEntity.address1_line2)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine3), orgCompany.Attributes, myEntity.address1_line3)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.City), orgCompany.Attributes, myEntity.address1_city)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ZipCode), orgCompany.Attributes, myEntity.address1_postalcode)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.State), orgCompany.Attributes, myEntity.address1_stateorprovince)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Country), orgCompany.Attributes, myEntity.address1_country)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Phone), orgCompany.Attributes, myEntity.telephone1)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.SecondPhone), orgCompany.Attributes, myEntity.telephone2)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Fax), orgCompany.Attributes, myEntity.fax)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Mobile), orgCompany.Attributes, myEntity.mobilephone)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Email), orgCompany.Attributes, myEntity.emailaddress1)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Website), orgCompany.Attributes, myEntity.websiteurl)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ModifiedOn), orgCompany.Attributes, myEntity.datemodif)
-                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.CreatedOn), orgCompany.Attributes, myEntity.datecreation)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.FirstName), orgContact.Attributes, myEntity.firstname)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.LastName), orgContact.Attributes, myEntity.lastname)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Title), orgContact.Attributes, myEntity.jobtitle)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine1), orgContact.Attributes, myEntity.address1_line1)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine2), orgContact.Attributes, myEntity.address1_line2)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.AddressLine3), orgContact.Attributes, myEntity.address1_line3)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.City), orgContact.Attributes, myEntity.address1_city)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ZipCode), orgContact.Attributes, myEntity.address1_postalcode)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.State), orgContact.Attributes, myEntity.address1_stateorprovince)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Country), orgContact.Attributes, myEntity.address1_country)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Phone), orgContact.Attributes, myEntity.telephone1)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.SecondPhone), orgContact.Attributes, myEntity.telephone2)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Fax), orgContact.Attributes, myEntity.fax)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Mobile), orgContact.Attributes, myEntity.mobilephone)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Email), orgContact.Attributes, myEntity.emailaddress1)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.Website), orgContact.Attributes, myEntity.websiteurl)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ModifiedOn), orgContact.Attributes, myEntity.datemodif)
+                _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.CreatedOn), orgContact.Attributes, myEntity.datecreation)
 
                 ' When the contact has no parent customer the column is absent, and parentcustomer
                 ' stays as the new MyEntity left it.
-                If (orgCompany.Attributes.ContainsKey(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID))) Then
+                If (orgContact.Attributes.ContainsKey(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID))) Then
 
                     ' A lookup value is an EntityReference, which CStr cannot convert, so its Name
                     ' is used. Any other type falls back to _setField.
-                    If (TypeOf (orgCompany.Attributes(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID))) Is EntityReference) Then
-                        Dim entRef As New EntityReference()
-                        entRef = CType(orgCompany.Attributes(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID)), EntityReference)
+                    If (TypeOf (orgContact.Attributes(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID))) Is EntityReference) Then
+                        Dim entRef As EntityReference = CType(orgContact.Attributes(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID)), EntityReference)
                         myEntity.parentcustomer = entRef.Name
                     Else
-                        _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID), orgCompany.Attributes, myEntity.parentcustomer)
+                        _setField(config.Entities(EntityName.Contact).FieldMapping(Entity.FieldName.ParentCustomerID), orgContact.Attributes, myEntity.parentcustomer)
                     End If
                 End If
 
@@ -208,30 +207,29 @@ Public Class CRM2011
                     config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Company)
                         })
 
-                Dim orgCompany As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(entityLogicalName.ToLower(), New Guid(contactidparam), cols)
+                Dim orgContact As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(entityLogicalName.ToLower(), New Guid(contactidparam), cols)
 
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.FirstName), orgCompany.Attributes, myEntity.firstname)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.FirstName), orgCompany.Attributes, myEntity.firstname)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.LastName), orgCompany.Attributes, myEntity.lastname)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Title), orgCompany.Attributes, myEntity.jobtitle)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine1), orgCompany.Attributes, myEntity.address1_line1)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine2), orgCompany.Attributes, myEntity.address1_line2)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine3), orgCompany.Attributes, myEntity.address1_line3)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.City), orgCompany.Attributes, myEntity.address1_city)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.ZipCode), orgCompany.Attributes, myEntity.address1_postalcode)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.State), orgCompany.Attributes, myEntity.address1_stateorprovince)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Country), orgCompany.Attributes, myEntity.address1_country)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Phone), orgCompany.Attributes, myEntity.telephone1)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.SecondPhone), orgCompany.Attributes, myEntity.telephone2)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Fax), orgCompany.Attributes, myEntity.fax)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Mobile), orgCompany.Attributes, myEntity.mobilephone)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Email), orgCompany.Attributes, myEntity.emailaddress1)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Website), orgCompany.Attributes, myEntity.websiteurl)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.ModifiedOn), orgCompany.Attributes, myEntity.datemodif)
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.CreatedOn), orgCompany.Attributes, myEntity.datecreation)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.FirstName), orgContact.Attributes, myEntity.firstname)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.LastName), orgContact.Attributes, myEntity.lastname)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Title), orgContact.Attributes, myEntity.jobtitle)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine1), orgContact.Attributes, myEntity.address1_line1)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine2), orgContact.Attributes, myEntity.address1_line2)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.AddressLine3), orgContact.Attributes, myEntity.address1_line3)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.City), orgContact.Attributes, myEntity.address1_city)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.ZipCode), orgContact.Attributes, myEntity.address1_postalcode)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.State), orgContact.Attributes, myEntity.address1_stateorprovince)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Country), orgContact.Attributes, myEntity.address1_country)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Phone), orgContact.Attributes, myEntity.telephone1)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.SecondPhone), orgContact.Attributes, myEntity.telephone2)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Fax), orgContact.Attributes, myEntity.fax)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Mobile), orgContact.Attributes, myEntity.mobilephone)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Email), orgContact.Attributes, myEntity.emailaddress1)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Website), orgContact.Attributes, myEntity.websiteurl)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.ModifiedOn), orgContact.Attributes, myEntity.datemodif)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.CreatedOn), orgContact.Attributes, myEntity.datecreation)
                 ' Leads hold the company as text. It goes into parentcustomer so that callers read
                 ' the company from the same member for both types.
-                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Company), orgCompany.Attributes, myEntity.parentcustomer)
+                _setField(config.Entities(EntityName.Lead).FieldMapping(Entity.FieldName.Company), orgContact.Attributes, myEntity.parentcustomer)
             End If
 
             ' Images and notes are read after the fields. If either call returns False, myEntity
@@ -289,28 +287,27 @@ Public Class CRM2011
 
         Try
 
-            Dim entityNameA As EntityName = EntityName.Annotation
-            Dim query_note As Query.QueryExpression = New QueryExpression(entityNameA.ToString().ToLower())
+            Dim query_note As Query.QueryExpression = New QueryExpression(EntityName.Annotation.ToString().ToLower())
             query_note.ColumnSet = New ColumnSet("objectid", "isdocument", "filename", "documentbody")
             ' The id is passed as a Like pattern with no wildcard, so only notes on this record
             ' match.
             query_note.Criteria.AddCondition(New ConditionExpression("objectid", ConditionOperator.Like, contactid.ToString()))
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
+            Dim notes As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
+            For Each note As Microsoft.Xrm.Sdk.Entity In notes
                 ' Text notes, including the Skype note, are skipped here.
-                If (Field.Attributes("isdocument")) Then
-                    If (Field.Attributes("filename") = "Cardiris_Front.jpg") Then
+                If (note.Attributes("isdocument")) Then
+                    If (note.Attributes("filename") = "Cardiris_Front.jpg") Then
                         frontIMGparam = IO.Path.GetTempFileName()
-                        Helpers.write_file_from_base64(Field.Attributes("documentbody"), frontIMGparam)
+                        Helpers.write_file_from_base64(note.Attributes("documentbody"), frontIMGparam)
 
-                    ElseIf (Field.Attributes("filename") = "Cardiris_Back.jpg") Then
+                    ElseIf (note.Attributes("filename") = "Cardiris_Back.jpg") Then
                         backIMGparam = IO.Path.GetTempFileName()
-                        Helpers.write_file_from_base64(Field.Attributes("documentbody"), backIMGparam)
+                        Helpers.write_file_from_base64(note.Attributes("documentbody"), backIMGparam)
 
-                    ElseIf (Field.Attributes("filename") = "Cardiris_Picture.jpg") Then
+                    ElseIf (note.Attributes("filename") = "Cardiris_Picture.jpg") Then
                         picIMGparam = IO.Path.GetTempFileName()
-                        Helpers.write_file_from_base64(Field.Attributes("documentbody"), picIMGparam)
+                        Helpers.write_file_from_base64(note.Attributes("documentbody"), picIMGparam)
                     End If
                 End If
             Next
@@ -344,28 +341,27 @@ Public Class CRM2011
             ' than the caller's old value.
             skype_param = ""
 
-            Dim entityNameA As EntityName = EntityName.Annotation
-            Dim query_note As Query.QueryExpression = New QueryExpression(entityNameA.ToString().ToLower())
+            Dim query_note As Query.QueryExpression = New QueryExpression(EntityName.Annotation.ToString().ToLower())
             query_note.ColumnSet = New ColumnSet("subject", "notetext", "isdocument")
             query_note.Criteria.AddCondition(New ConditionExpression("objectid", ConditionOperator.Like, contactid.ToString()))
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
+            Dim notes As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
 
             notetxt = ""
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
+            For Each note As Microsoft.Xrm.Sdk.Entity In notes
                 Dim ssubject As String = ""
-                If (Field.Attributes.ContainsKey("subject")) Then
-                    ssubject = Field.Attributes("subject")
+                If (note.Attributes.ContainsKey("subject")) Then
+                    ssubject = note.Attributes("subject")
                 End If
 
                 Dim snotetext As String = ""
-                If (Field.Attributes.ContainsKey("notetext")) Then
-                    snotetext = Field.Attributes("notetext")
+                If (note.Attributes.ContainsKey("notetext")) Then
+                    snotetext = note.Attributes("notetext")
                 End If
 
                 ' Document notes, which hold the card images, are skipped here; getimages reads
                 ' them.
-                If (Not Field.Attributes("isdocument")) Then
+                If (Not note.Attributes("isdocument")) Then
 
                     ' The first kept note gets no leading separator; each later one is preceded by
                     ' two CRLFs.
@@ -795,11 +791,11 @@ Public Class CRM2011
     ''' <summary>
     ''' Finds an account whose name matches accountName and returns its id; when several match, the
     ''' id of the last one returned wins. If none match and create_if_doesnot_exist is True, a new
-    ''' account is created with the name cut to its max length, and contact_created_here is set
+    ''' account is created with the name cut to its max length, and account_created_here is set
     ''' True. If none match and the flag is False, accountId keeps the value passed in.
-    ''' contact_created_here is never set back to False here, so callers must start it at False.
+    ''' account_created_here is never set back to False here, so callers must start it at False.
     ''' </summary>
-    Private Shared Function _getaccount(orgSrv As CrmServiceClient, config As Configuration, accountName As String, ByRef accountId As Guid, ByRef contact_created_here As Boolean,
+    Private Shared Function _getaccount(orgSrv As CrmServiceClient, config As Configuration, accountName As String, ByRef accountId As Guid, ByRef account_created_here As Boolean,
                                          Optional create_if_doesnot_exist As Boolean = True) As Boolean
         Dim ret As Boolean = False
         Dim attributeAccount As AttributeCollection
@@ -810,15 +806,15 @@ Public Class CRM2011
             query_exists.ColumnSet = New ColumnSet(config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Name),
                                                    config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.ID))
             query_exists.Criteria.AddCondition(config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Name), ConditionOperator.Like, accountName)
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_exists).Entities
+            Dim accounts As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_exists).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
-                attributeAccount = Field.Attributes
+            For Each account As Microsoft.Xrm.Sdk.Entity In accounts
+                attributeAccount = account.Attributes
                 accountId = attributeAccount.Item(config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.ID))
             Next
 
-            If (fields.Count = 0 And create_if_doesnot_exist) Then
-                contact_created_here = True
+            If (accounts.Count = 0 And create_if_doesnot_exist) Then
+                account_created_here = True
                 Dim accountConfig As Microsoft.Xrm.Sdk.Entity = New Microsoft.Xrm.Sdk.Entity("account")
                 Dim goodField As String = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Name)
 
@@ -874,80 +870,80 @@ Public Class CRM2011
             Dim colsAccount As Query.ColumnSet = New Query.ColumnSet(config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.ID))
             ' Only the ID column is read, so the Update below sends only the fields set here. A
             ' missing account throws here and returns False before any change is made.
-            Dim usrconta As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(accountConfig.LogicalName, companyidparam, colsAccount)
+            Dim orgAccount As Microsoft.Xrm.Sdk.Entity = orgSrv.Retrieve(accountConfig.LogicalName, companyidparam, colsAccount)
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.AddressLine1)
             If (Not _limitToMaxLen(config, param_address1_line1, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_line1
+            orgAccount(goodField) = param_address1_line1
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.AddressLine2)
             If (Not _limitToMaxLen(config, param_address1_line2, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_line2
+            orgAccount(goodField) = param_address1_line2
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.AddressLine3)
             If (Not _limitToMaxLen(config, param_address1_line3, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_line3
+            orgAccount(goodField) = param_address1_line3
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.City)
             If (Not _limitToMaxLen(config, param_address1_city, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_city
+            orgAccount(goodField) = param_address1_city
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.ZipCode)
             If (Not _limitToMaxLen(config, param_address1_postalcode, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_postalcode
+            orgAccount(goodField) = param_address1_postalcode
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.State)
             If (Not _limitToMaxLen(config, param_address1_stateorprovince, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_stateorprovince
+            orgAccount(goodField) = param_address1_stateorprovince
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Country)
             If (Not _limitToMaxLen(config, param_address1_country, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_address1_country
+            orgAccount(goodField) = param_address1_country
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Phone)
             If (Not _limitToMaxLen(config, param_telephone1, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_telephone1
+            orgAccount(goodField) = param_telephone1
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.SecondPhone)
             If (Not _limitToMaxLen(config, param_telephone2, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_telephone2
+            orgAccount(goodField) = param_telephone2
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Fax)
             If (Not _limitToMaxLen(config, param_fax, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_fax
+            orgAccount(goodField) = param_fax
 
             goodField = config.Entities(EntityName.Account).FieldMapping(Entity.FieldName.Website)
             If (Not _limitToMaxLen(config, param_websiteurl, goodField, EntityName.Account)) Then
                 Return False
             End If
-            usrconta(goodField) = param_websiteurl
+            orgAccount(goodField) = param_websiteurl
 
             ' Reference to primary contact.
             Dim refPrimContact As EntityReference = New EntityReference("contact", param_prim_contactid)
             ' Makes the card's contact the primary contact of this account.
-            usrconta("primarycontactid") = refPrimContact
+            orgAccount("primarycontactid") = refPrimContact
 
-            orgSrv.Update(usrconta)
+            orgSrv.Update(orgAccount)
 
             ret = True
 
@@ -972,14 +968,14 @@ Public Class CRM2011
 
         Try
             Dim noteconfig As Microsoft.Xrm.Sdk.Entity = New Microsoft.Xrm.Sdk.Entity("annotation")
-            Dim user As EntityReference
+            Dim objectRef As EntityReference
 
             If (entityname = EntityName.Contact) Then
-                user = New EntityReference("contact", contactGuid)
-                noteconfig("objectid") = user
+                objectRef = New EntityReference("contact", contactGuid)
+                noteconfig("objectid") = objectRef
             ElseIf (entityname = EntityName.Lead) Then
-                user = New EntityReference("lead", contactGuid)
-                noteconfig("objectid") = user
+                objectRef = New EntityReference("lead", contactGuid)
+                noteconfig("objectid") = objectRef
             End If
 
             noteconfig("subject") = subject
@@ -1041,24 +1037,24 @@ Public Class CRM2011
         Dim ret As Boolean = False
 
         Try
-            Dim base64Stream As String = Convert.ToBase64String(bytes)
+            Dim documentBody As String = Convert.ToBase64String(bytes)
 
             Dim noteconfig As Microsoft.Xrm.Sdk.Entity = New Microsoft.Xrm.Sdk.Entity("annotation")
-            Dim user As EntityReference
+            Dim objectRef As EntityReference
 
             If (entityName = EntityName.Contact) Then
-                user = New EntityReference("contact", contactGuid)
-                noteconfig("objectid") = user
+                objectRef = New EntityReference("contact", contactGuid)
+                noteconfig("objectid") = objectRef
             ElseIf (entityName = EntityName.Lead) Then
-                user = New EntityReference("lead", contactGuid)
-                noteconfig("objectid") = user
+                objectRef = New EntityReference("lead", contactGuid)
+                noteconfig("objectid") = objectRef
             End If
 
             noteconfig("subject") = subject
             noteconfig("notetext") = notes
             noteconfig("filename") = filename
             noteconfig("mimetype") = "image/jpeg"
-            noteconfig("documentbody") = base64Stream
+            noteconfig("documentbody") = documentBody
 
             orgSrv.Create(noteconfig)
             ret = True
@@ -1145,10 +1141,6 @@ Public Class CRM2011
                                         ) As Boolean
 
         Dim ret As Boolean = False
-        Dim myNotes As New String("")
-        Dim frontIMGparam As New String("")
-        Dim backIMGparam As New String("")
-        Dim picIMGparam As New String("")
 
         Try
             Dim contactentity As New Microsoft.Xrm.Sdk.Entity(entityName.ToString().ToLower())
@@ -1418,17 +1410,17 @@ Public Class CRM2011
                 End If
             End If
 
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_one_con).Entities
+            Dim records As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_one_con).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
-                outColl.Add(CType(Field.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.ID)), Guid))
+            For Each record As Microsoft.Xrm.Sdk.Entity In records
+                outColl.Add(CType(record.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.ID)), Guid))
 
                 ' Both dates use the same "s" format as _setField, so they compare as strings with
                 ' the dates held in MyEntity.
-                Dim datemodif As DateTime = CType(Field.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.ModifiedOn)), DateTime)
+                Dim datemodif As DateTime = CType(record.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.ModifiedOn)), DateTime)
                 outCollDateModif.Add(String.Format("{0:s}", datemodif))
 
-                Dim datecreated As DateTime = CType(Field.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.CreatedOn)), DateTime)
+                Dim datecreated As DateTime = CType(record.Attributes(config.Entities(entityName).FieldMapping(Entity.FieldName.CreatedOn)), DateTime)
                 outCollDateCreated.Add(String.Format("{0:s}", datecreated))
             Next
 
@@ -1455,21 +1447,20 @@ Public Class CRM2011
 
         Try
 
-            Dim entityNameA As EntityName = EntityName.Annotation
-            Dim query_note As QueryExpression = New QueryExpression(entityNameA.ToString().ToLower())
+            Dim query_note As QueryExpression = New QueryExpression(EntityName.Annotation.ToString().ToLower())
             query_note.ColumnSet = New ColumnSet("annotationid", "objectid", "subject", "notetext", "isdocument")
             query_note.Criteria.AddCondition(New ConditionExpression("objectid", ConditionOperator.Like, contactid.ToString()))
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
+            Dim notes As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
+            For Each note As Microsoft.Xrm.Sdk.Entity In notes
                 Dim ssubject As String = ""
-                If (Field.Attributes.ContainsKey("subject")) Then
-                    ssubject = Field.Attributes("subject")
+                If (note.Attributes.ContainsKey("subject")) Then
+                    ssubject = note.Attributes("subject")
                 End If
 
                 If (_skype = ssubject) Then
-                    If (Not Field.Attributes("isdocument")) Then
-                        orgSrv.Delete(EntityName.Annotation.ToString().ToLower(), CType(Field.Attributes("annotationid"), Guid))
+                    If (Not note.Attributes("isdocument")) Then
+                        orgSrv.Delete(EntityName.Annotation.ToString().ToLower(), CType(note.Attributes("annotationid"), Guid))
                     End If
                 End If
             Next
@@ -1499,17 +1490,17 @@ Public Class CRM2011
         query_note.ColumnSet = New ColumnSet("annotationid", "objectid", "isdocument", "filename")
         query_note.Criteria.AddCondition(New ConditionExpression("objectid", ConditionOperator.Like, contactid.ToString()))
         Try
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
+            Dim notes As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_note).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
+            For Each note As Microsoft.Xrm.Sdk.Entity In notes
                 Dim filename As String = ""
-                If (Field.Attributes.ContainsKey("filename")) Then
-                    filename = Field.Attributes("filename")
+                If (note.Attributes.ContainsKey("filename")) Then
+                    filename = note.Attributes("filename")
                 End If
 
                 If (imagename = filename) Then
-                    If (Field.Attributes("isdocument")) Then
-                        orgSrv.Delete(EntityName.Annotation.ToString().ToLower(), CType(Field.Attributes("annotationid"), Guid))
+                    If (note.Attributes("isdocument")) Then
+                        orgSrv.Delete(EntityName.Annotation.ToString().ToLower(), CType(note.Attributes("annotationid"), Guid))
                     End If
                 End If
             Next
@@ -1547,10 +1538,10 @@ Public Class CRM2011
                 query_one_con.Criteria.AddCondition(New ConditionExpression(config.Entities(targetEntity).FieldMapping(Entity.FieldName.ID), ConditionOperator.NotNull))
             End If
 
-            Dim fields As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_one_con).Entities
+            Dim records As DataCollection(Of Microsoft.Xrm.Sdk.Entity) = orgSrv.RetrieveMultiple(query_one_con).Entities
 
-            For Each Field As Microsoft.Xrm.Sdk.Entity In fields
-                outColl.Add(CType(Field.Attributes(config.Entities(targetEntity).FieldMapping(Entity.FieldName.ID)), Guid))
+            For Each record As Microsoft.Xrm.Sdk.Entity In records
+                outColl.Add(CType(record.Attributes(config.Entities(targetEntity).FieldMapping(Entity.FieldName.ID)), Guid))
             Next
 
             ret = True
