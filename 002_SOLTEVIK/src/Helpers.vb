@@ -110,22 +110,22 @@ Public Class Helpers
     Public Shared Function splitLngStr(ByVal str As String, ByRef forceDlg As Boolean) As stringsFromCI
         ' Reset first so the caller's earlier value never survives.
         forceDlg = False
-        ' Split always returns at least one element, so stri(0) exists even for an empty string.
-        Dim stri = str.Split("|"c)
+        ' Split always returns at least one element, so parts(0) exists even for an empty string.
+        Dim parts = str.Split("|"c)
         Dim i = 0
         ' The flag counts only as the first part and must match exactly. "FORCEDLGFLAG|Title|Type"
         ' gives forceDlg True, dlgTitle "Title" and labelConnType "Type".
-        If forceDlgFlag = stri(0) Then
+        If forceDlgFlag = parts(0) Then
             forceDlg = True
             i = 1
         End If
 
         Dim retStr = New stringsFromCI()
         Dim j = 0
-        For k As Integer = i To stri.Length - 1
+        For k As Integer = i To parts.Length - 1
             ' Parts past butonCancel match no Case and are dropped. Missing parts leave later
             ' fields Nothing.
-            retStr.setValue(j, stri(k))
+            retStr.setValue(j, parts(k))
             j = j + 1
         Next
 

@@ -104,7 +104,7 @@ Public Class LoginForm1
         Me.Close()
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub LoginForm1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' userCancel is reset on every load. Only OK clears it, so Cancel, the close box or Escape
         ' all report a cancel.
         Me.userCancel = True

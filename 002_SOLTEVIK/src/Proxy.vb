@@ -8,14 +8,14 @@ Public Class Proxy
         ' Try to get from ProxyServer library
         Dim _Server As String = ""
         Dim _Port As Object = 0
-        Dim _Id As String = ""
+        Dim _Log As String = ""
 
         ' Only a successful lookup is cached; after a failed Get, the next call asks again.
         If Not _proxy Is Nothing Then 'already defined, no need to retrieve from ProxyServer
             Return _proxy
         End If
 
-        If BRAROZO.ProxyServer.Get(_Server, _Port, _Id) Then
+        If BRAROZO.ProxyServer.Get(_Server, _Port, _Log) Then
             '   Add a new proxy
             _proxy = New WebProxy(_Server, CInt(_Port))
             Return _proxy

@@ -174,7 +174,6 @@ Public Class imp_exp
             ' changes it.
             Dim UseWindowsLogin As Boolean = False
 
-            _strFromCi = New stringsFromCI
             _strFromCi = Helpers.splitLngStr(lang, UseWindowsLogin)
 
             getCRMService = CRM2011.getCRMService(_organizationService,
@@ -200,7 +199,7 @@ Public Class imp_exp
             myRequest.LogicalName = param_EntityName
 
             ' Any response means the entity exists. A missing or unreadable entity throws instead.
-            Dim myResponse As RetrieveEntityResponse = CType(_organizationService.Execute(myRequest), RetrieveEntityResponse)
+            _organizationService.Execute(myRequest)
 
             EntityExists = True
         Catch ex As System.ServiceModel.FaultException(Of OrganizationServiceFault)
@@ -233,7 +232,7 @@ Public Class imp_exp
     ''' exception.
     ''' </summary>
     Public Function GetAContact(ByVal index As Integer) As Boolean
-        GetAContact = _GetAContact5(index)
+        GetAContact = _GetAContactAt(index)
     End Function
 
     Public Function GetAContactFromContactid(ByVal contactidparam As String) As Boolean
@@ -485,10 +484,10 @@ Public Class imp_exp
                                     param_company)
     End Function
 
-    Private Function _GetAContact5(ByVal index As Integer) As Boolean
-        _GetAContact5 = False
+    Private Function _GetAContactAt(ByVal index As Integer) As Boolean
+        _GetAContactAt = False
         Try
-            _GetAContact5 = CRM2011.getAContactFromContactid(_Entity,
+            _GetAContactAt = CRM2011.getAContactFromContactid(_Entity,
                                                              _organizationService,
                                                              _config,
                                                              _myEntity,
@@ -497,10 +496,10 @@ Public Class imp_exp
             ' SoapException must stay ahead of the general Exception handler. Otherwise this
             ' branch would never run and the fault detail text would be lost.
             MessageBox.Show(ex.Message & vbCrLf & ex.Detail.InnerText, "Cardiris (GetAContact)", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            _GetAContact5 = False
+            _GetAContactAt = False
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Cardiris (GetAContact)", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            _GetAContact5 = False
+            _GetAContactAt = False
         End Try
     End Function
 
