@@ -1,4 +1,4 @@
-''' <summary>C1 connect and C2 the login dialog.</summary>
+''' <summary>Connecting and the login dialog.</summary>
 Public Class ConnectTests
 
     <Fact>

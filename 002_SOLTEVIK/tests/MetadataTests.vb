@@ -1,4 +1,4 @@
-''' <summary>C8 entity metadata, C9 entity exists, C10 choosing an organisation.</summary>
+''' <summary>Entity metadata, whether an entity exists, and choosing an organisation.</summary>
 Public Class MetadataTests
 
     Private Shared Function Lines(crm As imp_exp) As List(Of String)

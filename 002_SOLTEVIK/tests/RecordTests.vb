@@ -1,7 +1,7 @@
 Imports Microsoft.Xrm.Sdk
 Imports Microsoft.Xrm.Sdk.Query
 
-''' <summary>C3 add a card, C4 read records, C5 search, C6 update, C7 notes and images.</summary>
+''' <summary>Adding a card, reading, searching and updating records, and their notes and images.</summary>
 Public Class RecordTests
 
     <Fact>
