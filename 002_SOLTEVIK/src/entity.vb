@@ -115,7 +115,7 @@ Public Class Entity
                 _fieldMapping.Add(FieldName.Fax, ini.GetCle(Path_INI_file, "FieldMapping-account", "Fax"))
                 _fieldMapping.Add(FieldName.Website, ini.GetCle(Path_INI_file, "FieldMapping-account", "Website"))
 
-                Dim address As Object = ini.GetCle(Path_INI_file, "FieldMapping-account", "Address")
+                Dim address As String = ini.GetCle(Path_INI_file, "FieldMapping-account", "Address")
                 If address IsNot Nothing Then
                     Dim arrayAddress As String() = address.Split("+")
                     If arrayAddress.Length > 0 Then _fieldMapping.Add(FieldName.AddressLine1, arrayAddress(0))
@@ -164,7 +164,7 @@ Public Class Entity
                 _fieldMapping.Add(FieldName.Notes, ini.GetCle(Path_INI_file, "FieldMapping-contact", "Notes"))
 
                 ' Same "+" format as the account Address value.
-                Dim address As Object = ini.GetCle(Path_INI_file, "FieldMapping-contact", "Address")
+                Dim address As String = ini.GetCle(Path_INI_file, "FieldMapping-contact", "Address")
                 If address IsNot Nothing Then
                     Dim arrayAddress As String() = address.Split("+")
                     If arrayAddress.Length > 0 Then _fieldMapping.Add(FieldName.AddressLine1, arrayAddress(0))
@@ -211,7 +211,7 @@ Public Class Entity
                 _fieldMapping.Add(FieldName.Notes, ini.GetCle(Path_INI_file, "FieldMapping-lead", "Notes"))
 
                 ' Same "+" format as the account Address value.
-                Dim address As Object = ini.GetCle(Path_INI_file, "FieldMapping-lead", "Address")
+                Dim address As String = ini.GetCle(Path_INI_file, "FieldMapping-lead", "Address")
                 If address IsNot Nothing Then
                     Dim arrayAddress As String() = address.Split("+")
                     If arrayAddress.Length > 0 Then _fieldMapping.Add(FieldName.AddressLine1, arrayAddress(0))
